@@ -8,6 +8,7 @@ using System.Text;
 using System.Drawing;
 using Dbasic;
 using Dbasic.EnhancedControls;
+using Timer = System.Windows.Forms.Timer;
 
 namespace Dbasic {
 	/// <summary>
@@ -268,11 +269,13 @@ namespace Dbasic {
 				this.b4pdir=Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase);
 				this.cPPC="true";
 				// "file:\\" is 6 characters long, so Remove(0,6) leaves the bare path. The
-				// platform check runs only when that prefix was present.
+				// platform check runs only when that prefix was present. Where the directory
+				// reads "file:/..." (Mono on Linux), the 5 characters of "file:" are removed.
 				if (b4pdir.StartsWith("file:\\")) {
 					b4pdir=b4pdir.Remove(0,6);
 					if (Environment.OSVersion.Platform!=PlatformID.WinCE) cPPC="false";
 				}
+				else if (b4pdir.StartsWith("file:")) b4pdir=b4pdir.Remove(0,5);
 
 				var__main_args=args;
 				initialize();
