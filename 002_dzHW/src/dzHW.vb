@@ -45,9 +45,11 @@ Public Class dzHW
         ByRef ps As SPS) _
         As Boolean
 
+    ' The strings go as plain pointers (a null one where Nothing is passed), the form that Mono
+    ' can also marshal.
     Private Declare Function FindWindow Lib "coredll.dll" ( _
-        ByVal lpClassName As String, _
-        ByVal lpWindowName As String) _
+        <MarshalAs(UnmanagedType.LPTStr)> ByVal lpClassName As String, _
+        <MarshalAs(UnmanagedType.LPTStr)> ByVal lpWindowName As String) _
         As IntPtr
 
     Private Declare Function SetForegroundWindow Lib "coredll.dll" ( _

@@ -36,8 +36,11 @@ Implements IDisposable
 
     End Sub
 
+    ' The strings go as plain pointers (a null one where Nothing is passed), the form that Mono
+    ' can also marshal.
     Private Declare Function FindWindow Lib "USER32.DLL" Alias "FindWindowA" _
-        (ByVal lpClassName As String, ByVal lpWindowName As String) As IntPtr
+        (<MarshalAs(UnmanagedType.LPStr)> ByVal lpClassName As String, _
+        <MarshalAs(UnmanagedType.LPStr)> ByVal lpWindowName As String) As IntPtr
     Private Declare Function PostMessage Lib "USER32.DLL" Alias "PostMessageA" _
         (ByVal hWnd As IntPtr, ByVal wMsg As Integer, ByVal wParam As Integer, _
         ByVal lParam As Integer) As Boolean
