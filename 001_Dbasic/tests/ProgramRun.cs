@@ -81,9 +81,11 @@ sealed class ProgramRun {
 		Main.Invoke(action);
 	}
 
+	IAsyncResult pending;
+
 	/// <summary>Runs the action on the UI thread without waiting, for one that opens a dialog.</summary>
 	public void Post(Action action) {
-		Main.BeginInvoke(action);
+		pending=Main.BeginInvoke(action);
 	}
 
 	/// <summary>Waits until the program shows the form of that name.</summary>
@@ -108,14 +110,17 @@ sealed class ProgramRun {
 		Do(()=>typeof(Control).GetMethod("OnClick",BindingFlags.NonPublic|BindingFlags.Instance).Invoke(box,new object[]{EventArgs.Empty}));
 	}
 
-	/// <summary>Waits for a message box, presses its button and gives back its caption.</summary>
+	/// <summary>
+	/// Waits for a message box, presses its button and gives back its caption once the action that
+	/// opened it has returned.
+	/// </summary>
 	public string Answer(string button) {
 		Form box=null;
 		Wait(()=>(box=Application.OpenForms.Cast<Form>().FirstOrDefault(f=>f.GetType().Name=="MessageBoxForm"&&f.Visible))!=null);
 		Assert.NotNull(box);
 		string caption=box.Text;
 		box.Invoke(new Action(()=>box.Controls.OfType<Button>().First(c=>c.Text.Replace("&","")==button).PerformClick()));
-		Wait(()=>!box.Visible);
+		Wait(()=>pending.IsCompleted);
 		return caption;
 	}
 

@@ -286,6 +286,16 @@ public class SettingsTests : IDisposable {
 	}
 
 	[Fact]
+	public void ClosingAnotherFormsWindowEndsTheProgramToo() {
+		run=new ProgramRun();
+		run.Menu("displaysetup");
+		Form display=run.Showing("display");
+		run.Post(()=>display.Close());
+		Assert.True(run.Ended());
+		Assert.Empty(run.Field<System.Collections.Hashtable>("htControls"));
+	}
+
+	[Fact]
 	public void AnErrorInASubAsksAndNoEndsTheProgram() {
 		Directory.CreateDirectory(Backup);
 		run=new ProgramRun();
