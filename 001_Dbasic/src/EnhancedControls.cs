@@ -75,13 +75,15 @@ namespace Dbasic.EnhancedControls {
 
 		/// <summary>
 		/// The first form shown is the main form, which Main hands to Application.Run. Any later
-		/// call shows this form in place of the one shown before.
+		/// call shows this form in place of the one shown before, at the same spot.
 		/// </summary>
 		public void show() {
 			if (b.mainForm==null) b.mainForm=this;
 			else if (b.shownForm!=this) {
+				StartPosition=FormStartPosition.Manual;
+				Location=b.shownForm.Location;
 				Show();
-				if (b.shownForm!=null) b.shownForm.Hide();
+				b.shownForm.Hide();
 			}
 			b.shownForm=this;
 		}
