@@ -60,6 +60,7 @@ sealed class ProgramRun {
 		ConstructorInfo ctor=type.GetConstructor(new[]{typeof(string[])});
 		ui=new Thread(()=>ctor.Invoke(b,new object[]{args}));
 		ui.SetApartmentState(ApartmentState.STA);
+		ui.IsBackground=true;
 		ui.Start();
 		Wait(()=>!ui.IsAlive||(Main!=null&&Main.IsHandleCreated&&Main.Visible));
 	}
