@@ -42,7 +42,8 @@ Public Class dzHW
         As Integer
 
     Private Declare Function GetSystemPowerStatus Lib "coredll.dll" Alias "GetSystemPowerStatusEx" ( _
-        ByRef ps As SPS) _
+        ByRef ps As SPS, _
+        ByVal fUpdate As Boolean) _
         As Boolean
 
     ' The strings go as plain pointers (a null one where Nothing is passed), the form that Mono
@@ -77,8 +78,9 @@ Public Class dzHW
 
 #Region " Structures "
     ''' <summary>
-    ''' Fields are declared in the order GetSystemPowerStatusEx writes them, and the methods below
-    ''' depend on that order. Do not reorder or insert fields.
+    ''' Fields are declared in the order GetSystemPowerStatusEx writes them, the whole record with
+    ''' the backup battery's fields last, and the methods below depend on that order. Do not
+    ''' reorder or insert fields.
     ''' </summary>
     Protected Friend Structure SPS
         Public b1 As Byte
@@ -87,6 +89,12 @@ Public Class dzHW
         Public b4 As Byte
         Public i1 As Integer
         Public i2 As Integer
+        Public b5 As Byte
+        Public b6 As Byte
+        Public b7 As Byte
+        Public b8 As Byte
+        Public i3 As Integer
+        Public i4 As Integer
     End Structure
 #End Region
 
@@ -227,7 +235,7 @@ Public Class dzHW
         Dim ret As Boolean
         Dim ps As New SPS
         Try
-            ret = GetSystemPowerStatus(ps)
+            ret = GetSystemPowerStatus(ps, True)
             ' AC line status is in the first byte. The API uses 255 to mean unknown.
             Return ps.b1
         Catch ex As Exception
@@ -239,7 +247,7 @@ Public Class dzHW
         Dim ret As Boolean
         Dim ps As New SPS
         Try
-            ret = GetSystemPowerStatus(ps)
+            ret = GetSystemPowerStatus(ps, True)
             ' Battery percent is in the third byte, from 0 to 100, or 255 when unknown.
             Return ps.b3
         Catch ex As Exception

@@ -28,6 +28,14 @@ typedef struct {
 	int life_time, full_life_time;
 } power_status;
 
+/* SYSTEM_POWER_STATUS_EX, the Windows CE form: the same, then the backup battery's four bytes and
+ * two integers. */
+typedef struct {
+	power_status main;
+	unsigned char reserved2, backup_flag, backup_percent, reserved3;
+	int backup_life_time, backup_full_life_time;
+} power_status_ex;
+
 static int x_failed;
 
 static int ignore_x_error(Display *display, XErrorEvent *error) {
@@ -198,10 +206,14 @@ int GetSystemPowerStatus(power_status *status) {
 	return 1;
 }
 
-/* The Windows CE form; the second argument (fUpdate) makes no difference here. */
-int GetSystemPowerStatusEx(power_status *status, int update) {
+/* The Windows CE form, the whole record with the backup battery unknown; the second argument
+ * (fUpdate) makes no difference here. */
+int GetSystemPowerStatusEx(power_status_ex *status, int update) {
 	(void)update;
-	return GetSystemPowerStatus(status);
+	status->reserved2 = status->reserved3 = 0;
+	status->backup_flag = status->backup_percent = 255;
+	status->backup_life_time = status->backup_full_life_time = -1;
+	return GetSystemPowerStatus(&status->main);
 }
 
 /* The device's HAL: only the reboot request is accepted, and recorded; any other code fails. */
