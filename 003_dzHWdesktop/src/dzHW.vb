@@ -45,7 +45,7 @@ Implements IDisposable
         (ByVal hWnd As IntPtr, ByVal wMsg As Integer, ByVal wParam As Integer, _
         ByVal lParam As Integer) As Boolean
     Private Declare Function _
-        SetForegroundWindow Lib "user32" (ByVal hwnd As IntPtr) As Long
+        SetForegroundWindow Lib "user32" (ByVal hwnd As IntPtr) As Integer
     Public Function BringWindowToFront(ByVal WindowName As String) As Boolean
         Try
             Dim hWnd As IntPtr

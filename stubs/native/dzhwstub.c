@@ -110,7 +110,7 @@ void *FindWindowA(const char *class_name, const char *title) {
 }
 
 /* Raises a shown window and gives it the input focus; nonzero on success. */
-long SetForegroundWindow(void *window) {
+int SetForegroundWindow(void *window) {
 	Display *d = display();
 	XWindowAttributes attributes;
 	if (!d || !window) return 0;
