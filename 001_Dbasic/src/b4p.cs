@@ -359,9 +359,10 @@ namespace Dbasic {
 			double var__autoadjust_loop2;
 			string ret;
 			try {
-				// In portrait (height greater than width) the factor is width/240, rounded to one
-				// decimal. For example, a width of 480 gives 2.0 and a width of 240 gives 1.0.
-				if (double.Parse(((Control)htControls["_"+Dbasic.Other.FixRuntimeControlName(var__autoadjust_formname,"autoadjust").ToLower(cul)]).Height.ToString(cul),cul)>double.Parse(((Control)htControls["_"+Dbasic.Other.FixRuntimeControlName(var__autoadjust_formname,"autoadjust").ToLower(cul)]).Width.ToString(cul),cul)){
+				// In portrait (height greater than or equal to width, a square form too) the factor
+				// is width/240, rounded to one decimal. For example, a width of 480 gives 2.0 and a
+				// width of 240 gives 1.0.
+				if (double.Parse(((Control)htControls["_"+Dbasic.Other.FixRuntimeControlName(var__autoadjust_formname,"autoadjust").ToLower(cul)]).Height.ToString(cul),cul)>=double.Parse(((Control)htControls["_"+Dbasic.Other.FixRuntimeControlName(var__autoadjust_formname,"autoadjust").ToLower(cul)]).Width.ToString(cul),cul)){
 					xScale=Math.Round((double.Parse(((Control)htControls["_"+Dbasic.Other.FixRuntimeControlName(var__autoadjust_formname,"autoadjust").ToLower(cul)]).Width.ToString(cul),cul)/240),1).ToString(cul);
 					yScale=xScale;
 				}
@@ -433,13 +434,10 @@ namespace Dbasic {
 		}
 
 		/// <summary>
-		/// Scales the backup form before showing it. Because scaling compounds, every visit through
-		/// this menu scales the form again.
+		/// Shows the backup form, which app_start has scaled once.
 		/// </summary>
 		private string __main_twbackup_click() {
 			try {
-				__autoadjust_run("Main.Form1");
-
 				__main_form1.show();
 				return "";
 			}catch(Exception ex){ShowError(ex,"__main_twbackup_click");return "";}  
@@ -869,11 +867,12 @@ namespace Dbasic {
 					__main_funits.Checked=bool.Parse("false".ToLower(cul));
 					__main_cunits.Checked=bool.Parse("true".ToLower(cul));
 				}
-				// The display settings are loaded before scaling. The main and Display forms are
-				// each scaled only once, here.
+				// The display settings are loaded before scaling. The main, Display and backup forms
+				// are each scaled only once, here.
 				__main_displaysettings();
 				__autoadjust_run("Main.MainFrm");
 				__autoadjust_run("Main.Display");
+				__autoadjust_run("Main.Form1");
 				__main_mainfrm.show();
 				ret="";
 			}catch(Exception ex){ShowError(ex,"__main_app_start");ret="";}  
@@ -987,12 +986,10 @@ namespace Dbasic {
 		}
 
 		/// <summary>
-		/// Same as the main form's Backup/Restore, including the compounding rescale on each visit.
+		/// Same as the main form's Backup/Restore.
 		/// </summary>
 		private string __main_twbackup2_click() {
 			try {
-				__autoadjust_run("Main.Form1");
-
 				__main_form1.show();
 				return "";
 			}catch(Exception ex){ShowError(ex,"__main_twbackup2_click");return "";}  

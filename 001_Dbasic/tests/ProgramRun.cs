@@ -82,6 +82,11 @@ sealed class ProgramRun {
 		Main.Invoke(action);
 	}
 
+	/// <summary>Runs one of the program's subs on the UI thread and waits for it.</summary>
+	public void Call(string sub,params object[] args) {
+		Do(()=>type.GetMethod(sub,BindingFlags.NonPublic|BindingFlags.Instance).Invoke(b,args));
+	}
+
 	IAsyncResult pending;
 
 	/// <summary>Runs the action on the UI thread without waiting, for one that opens a dialog.</summary>

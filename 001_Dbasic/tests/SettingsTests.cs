@@ -1,4 +1,5 @@
 using System;
+using System.Drawing;
 using System.IO;
 using System.Linq;
 using System.Windows.Forms;
@@ -223,14 +224,26 @@ public class SettingsTests : IDisposable {
 	}
 
 	[Fact]
-	public void BackupRestoreOpensTheBackupFormAndCancelReturns() {
+	public void BackupRestoreOpensTheBackupFormScaledOnceAndCancelReturns() {
 		run=new ProgramRun();
+		Form backup=run.Control<Form>("form1");
+		Button cancel=run.Control<Button>("cancelbackup");
+		Rectangle placed=cancel.Bounds;
+		// Sized as on a larger screen after the start scaled it: no visit scales it again.
+		run.Do(()=>backup.Size=new Size(360,400));
 		run.Menu("twbackup");
-		Form backup=run.Showing("form1");
+		run.Showing("form1");
 		Assert.Equal("TW Backup",backup.Text);
 		run.Press("cancelbackup");
 		run.Showing("mainfrm");
 		Assert.False(backup.Visible);
+		run.Menu("twbackup2");
+		run.Showing("form1");
+		Assert.Equal(placed,cancel.Bounds);
+		// A square form is scaled as a portrait one, by its width over 240.
+		run.Do(()=>backup.Size=new Size(480,480));
+		run.Call("__autoadjust_run","Main.Form1");
+		Assert.Equal(new Rectangle(placed.X*2,placed.Y*2,placed.Width*2,placed.Height*2),cancel.Bounds);
 	}
 
 	static readonly string[] Names={"usertime","fupdate","nextupdate","Forecast","Links","Summary","Current","Radars","Units","Connect","userauto","ONtime","OFFtime","Code","radar1","EnableONOFF"};
