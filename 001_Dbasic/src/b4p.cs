@@ -465,6 +465,8 @@ namespace Dbasic {
 				availableIcons1="_"+Dbasic.Other.FixRuntimeControlName("availableIcons","main").ToLower(cul);
 				htControls.Remove(availableIcons1);
 				htControls.Add(availableIcons1,availableIcons);
+				// The combo is emptied too, so each visit lists the names once.
+				__main_iconlist.Items.Clear();
 				this.Other.FileSearch("__main_availableicons",b4pdir+"\\plgFiles","*.plg").ToString(cul);
 				arrname="0";
 				// Count minus one is the last index. With no .plg files this is -1 and the loop
@@ -480,8 +482,6 @@ namespace Dbasic {
 					fileout=shortfilename.Replace("\\Program Files\\TitaniumWeather\\plgFiles\\","");
 					((ArrayList)htControls["__main_availableicons"]).RemoveAt((int)(arrname==""?0d:double.Parse(arrname,cul)));
 					((ArrayList)htControls["__main_availableicons"]).Insert((int)(arrname==""?0d:double.Parse(arrname,cul)),fileout);
-					// Items are appended, not cleared, so each time the display form is opened the
-					// names are added to the combo again.
 					__main_iconlist.Items.Add(fileout);
 					double next;
 					arrname=(next=(var__main_iconpopulate_loop1+=1)).ToString(cul);;
@@ -1025,8 +1025,7 @@ namespace Dbasic {
 		}
 
 		/// <summary>
-		/// The combo is refilled before the form is shown. Because the items are appended, each
-		/// visit adds the names again.
+		/// The combo is refilled before the form is shown.
 		/// </summary>
 		private string __main_displaysetup_click() {
 			try {
