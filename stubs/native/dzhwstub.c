@@ -22,7 +22,7 @@
 /* FILE_DEVICE_HAL << 16 | FILE_ANY_ACCESS << 14 | 15 << 2 | METHOD_BUFFERED */
 #define IOCTL_HAL_REBOOT ((0x101 << 16) | (0 << 14) | (15 << 2) | 0)
 
-/* SYSTEM_POWER_STATUS as the callers declare it: four bytes, then two integers. */
+/* SYSTEM_POWER_STATUS as 003_dzHWdesktop declares it: four bytes, then two integers. */
 typedef struct {
 	unsigned char ac_line, battery_flag, battery_percent, reserved;
 	int life_time, full_life_time;
