@@ -49,11 +49,9 @@ Implements IDisposable
     Public Function BringWindowToFront(ByVal WindowName As String) As Boolean
         Try
             Dim hWnd As IntPtr
-            Dim ClassName As String
-            ClassName = Nothing
             ' A Nothing class name matches windows of any class, so only the title has to match,
             ' and it must match exactly.
-            hWnd = FindWindow(ClassName, WindowName)
+            hWnd = FindWindow(Nothing, WindowName)
             If hWnd.Equals(IntPtr.Zero) Then Return False
             ' Any exception also yields False, so False does not tell a missing window apart from
             ' a failed call.
@@ -65,9 +63,7 @@ Implements IDisposable
     Public Function BringWindowToFrontC(ByVal ClassName As String) As Boolean
         Try
             Dim hWnd As IntPtr
-            Dim WindowName As String
-            WindowName = Nothing
-            hWnd = FindWindow(ClassName, WindowName)
+            hWnd = FindWindow(ClassName, Nothing)
             If hWnd.Equals(IntPtr.Zero) Then Return False
             Return (SetForegroundWindow(hWnd) <> 0)
         Catch ex As Exception
@@ -78,9 +74,7 @@ Implements IDisposable
             ByVal wParam As Integer, ByVal lParam As Integer) As Boolean
         Try
             Dim hWnd As IntPtr
-            Dim ClassName As String
-            ClassName = Nothing
-            hWnd = FindWindow(ClassName, WindowName)
+            hWnd = FindWindow(Nothing, WindowName)
             If hWnd.Equals(IntPtr.Zero) Then Return False
             ' Queues the message and returns without waiting for the window to handle it.
             Return PostMessage(hWnd, wMsg, wParam, lParam)
@@ -92,9 +86,7 @@ Implements IDisposable
             ByVal wParam As Integer, ByVal lParam As Integer) As Boolean
         Try
             Dim hWnd As IntPtr
-            Dim WindowName As String
-            WindowName = Nothing
-            hWnd = FindWindow(ClassName, WindowName)
+            hWnd = FindWindow(ClassName, Nothing)
             If hWnd.Equals(IntPtr.Zero) Then Return False
             Return PostMessage(hWnd, wMsg, wParam, lParam)
         Catch ex As Exception
@@ -133,14 +125,13 @@ Implements IDisposable
 
 
     Public Function SoftReset() As Integer
-        Dim DeviceType As Integer = 0
         Return 0
     End Function
 
     Public Function GetACLineStatus() As Integer
         Try
             Dim ps As SPS
-            Dim arf As Boolean = GetSystemPowerStatus(ps)
+            GetSystemPowerStatus(ps)
             ' 0 means offline, 1 means online and 255 means unknown.
             Return ps.b1
         Catch ex As Exception
@@ -150,7 +141,7 @@ Implements IDisposable
     Public Function GetBatteryLifePercent() As Integer
         Try
             Dim ps As SPS
-            Dim arf As Boolean = GetSystemPowerStatus(ps)
+            GetSystemPowerStatus(ps)
             ' Ranges 0 to 100, and 255 means unknown.
             Return ps.b3
         Catch ex As Exception
