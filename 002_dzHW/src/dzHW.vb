@@ -198,7 +198,7 @@ Public Class dzHW
     End Function
 
     Public Function SoftReset() As Integer
-        Dim code As Integer = 0
+        Dim bytesReturned As Integer = 0
 
         Dim IOCTL_HAL_REBOOT As Integer = CTL_CODE(FILE_DEVICE_HAL, _
                15, METHOD_BUFFERED, FILE_ANY_ACCESS)
@@ -206,7 +206,7 @@ Public Class dzHW
         ' Reboot takes no input or output data, so both buffers are IntPtr.Zero with size 0. On
         ' success the device restarts, so a return here is not expected.
         Return KernelIoControl(IOCTL_HAL_REBOOT, IntPtr.Zero, 0, _
-                                IntPtr.Zero, 0, code)
+                                IntPtr.Zero, 0, bytesReturned)
     End Function
 
     ''' <summary>
@@ -232,10 +232,9 @@ Public Class dzHW
     End Function
 
     Public Function GetACLineStatus() As Integer
-        Dim ret As Boolean
         Dim ps As New SPS
         Try
-            ret = GetSystemPowerStatus(ps, True)
+            GetSystemPowerStatus(ps, True)
             ' AC line status is in the first byte. The API uses 255 to mean unknown.
             Return ps.b1
         Catch ex As Exception
@@ -244,10 +243,9 @@ Public Class dzHW
     End Function
 
     Public Function GetBatteryLifePercent() As Integer
-        Dim ret As Boolean
         Dim ps As New SPS
         Try
-            ret = GetSystemPowerStatus(ps, True)
+            GetSystemPowerStatus(ps, True)
             ' Battery percent is in the third byte, from 0 to 100, or 255 when unknown.
             Return ps.b3
         Catch ex As Exception
