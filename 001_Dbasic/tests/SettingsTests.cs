@@ -5,7 +5,7 @@ using System.Linq;
 using System.Windows.Forms;
 using Xunit;
 
-/// <summary>The settings program's jobs, driven through its forms, menus and controls.</summary>
+/// <summary>What the settings program does, driven through its forms, menus and controls.</summary>
 public class SettingsTests : IDisposable {
 	const string S=ProgramRun.Settings,P=ProgramRun.Pages;
 	static readonly string Dir=ProgramRun.Dir,Backup=Path.Combine(ProgramRun.Dir,"TWBackup.txt");

@@ -1,9 +1,9 @@
 Imports System.IO
 Imports Xunit
 
-''' <summary>002_dzHW's dzHW: the shared jobs, and the input panel and soft reset of the device.</summary>
+''' <summary>002_dzHW's dzHW: the shared tests, and the input panel and soft reset of the device.</summary>
 Public Class dzHWTests
-    Inherits HardwareJobs
+    Inherits SharedHardwareTests
 
     Protected Overrides Function NewHardware() As Object
         Return New Global.dzHW.dzHW

@@ -1,9 +1,9 @@
 Imports System.IO
 Imports Xunit
 
-''' <summary>003_dzHWdesktop's dzHW: the shared jobs, and what reads fixed values by design.</summary>
+''' <summary>003_dzHWdesktop's dzHW: the shared tests, and what reads fixed values by design.</summary>
 Public Class dzHWdesktopTests
-    Inherits HardwareJobs
+    Inherits SharedHardwareTests
 
     Protected Overrides Function NewHardware() As Object
         Return New Global.dzHWdesktop.dzHW

@@ -3,10 +3,10 @@ Imports System.Threading
 Imports Xunit
 
 ''' <summary>
-''' The jobs that both dzHW libraries share, run on the dzHW that NewHardware makes, against windows
+''' The tests that both dzHW libraries share, run on the dzHW that NewHardware makes, against windows
 ''' that the test opens under Xvfb (xmessage) and a power-supply folder that the test writes.
 ''' </summary>
-Public MustInherit Class HardwareJobs
+Public MustInherit Class SharedHardwareTests
     Implements IDisposable
 
     Private Const WM_USER As Integer = &H400
@@ -35,7 +35,7 @@ Public MustInherit Class HardwareJobs
 
     ''' <summary>Opens a window with that title and class (WM_CLASS name) and waits until it shows.</summary>
     Private Function OpenWindow(ByVal windowClass As String) As String
-        Dim title As String = windowClass & " " & GetType(HardwareJobs).Assembly.GetName().Name
+        Dim title As String = windowClass & " " & GetType(SharedHardwareTests).Assembly.GetName().Name
         windows.Add(Process.Start("xmessage", String.Format("-name {0} -title ""{1}"" {0}", windowClass, title)))
         For i As Integer = 1 To 100
             If Run("xwininfo", "-name """ & title & """").StartsWith(vbLf & "xwininfo") Then Exit For
